@@ -24,6 +24,6 @@ $psql -d negempresa -f src/Empresa.sql
 display() { if [ -n "${DISPLAY:-}" ]; then "$@"; else xvfb-run -a "$@"; fi; }
 case "${1:-}" in
   test) display dotnet test tests ;;
-  example) shift; dotnet build example -v q -nologo >/dev/null; display mono example/bin/Debug/net48/NEGEmpresa.Ejemplo.exe "$@" ;;
+  example) shift; out=$(dotnet build example -v q -nologo) || { echo "$out"; exit 1; }; display mono example/bin/Debug/net48/NEGEmpresa.Ejemplo.exe "$@" ;;
   *) echo "usage: bash run.sh test | bash run.sh example ID_EMPRESA ID_HIJA METODO [ARGUMENTOS...]" >&2; exit 2 ;;
 esac
