@@ -15,7 +15,7 @@ if [ ! -s "$PGDATA/PG_VERSION" ]; then
   mkdir -p "$PGDATA"; [ "$(id -u)" = 0 ] && chown postgres "$PGDATA"
   as_pg "$PGBIN/initdb" -D "$PGDATA" -A trust -U postgres >/dev/null
 fi
-as_pg "$PGBIN/pg_ctl" -D "$PGDATA" status >/dev/null ||
+"$PGBIN/pg_isready" -q -h 127.0.0.1 -p 54329 ||
   as_pg "$PGBIN/pg_ctl" -D "$PGDATA" -w -l "$PGDATA/log" -o "-c listen_addresses=127.0.0.1 -p 54329 -k /tmp" start >/dev/null
 psql="env PGOPTIONS=--client-min-messages=warning psql -h 127.0.0.1 -p 54329 -U postgres -q -v ON_ERROR_STOP=1"
 [ "$($psql -tAc "SELECT 1 FROM pg_database WHERE datname='negempresa'")" = 1 ] || $psql -c "CREATE DATABASE negempresa"
