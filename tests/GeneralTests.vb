@@ -93,45 +93,30 @@ Public Class GeneralTests
         Assert.Equal("12,21", Predeterminados("EmpLogo"))
     End Sub
 
+    ''' <summary>Calls the four Update_Check* (for type 1) and returns the defaults of the four tables after them.</summary>
+    Private Function MarcarTodas(ByVal empresa As General, ByVal predeterminado As Boolean) As String()
+        empresa.Update_CheckBanco(predeterminado)
+        empresa.Update_CheckDomicilio(predeterminado, 1)
+        empresa.Update_CheckContacto(predeterminado, 1)
+        empresa.Update_CheckLogo(predeterminado)
+        Return {Predeterminados("EmpBanco"), Predeterminados("EmpDireccion"), Predeterminados("EmpContacto"), Predeterminados("EmpLogo")}
+    End Function
+
     <Fact>
     Public Sub Update_Check_ConFalseNoCambiaNada()
-        Dim empresa As New General(1, 12)
-        empresa.Update_CheckBanco(False)
-        empresa.Update_CheckDomicilio(False, 1)
-        empresa.Update_CheckContacto(False, 1)
-        empresa.Update_CheckLogo(False)
-        Assert.Equal("11,21", Predeterminados("EmpBanco"))
-        Assert.Equal("11,13,21", Predeterminados("EmpDireccion"))
-        Assert.Equal("11,13,21", Predeterminados("EmpContacto"))
-        Assert.Equal("11,21", Predeterminados("EmpLogo"))
+        Assert.Equal({"11,21", "11,13,21", "11,13,21", "11,21"}, MarcarTodas(New General(1, 12), False))
     End Sub
 
     <Fact>
     Public Sub Update_Check_ConHijaDeOtraEmpresaNoDejaNinguna()
-        Dim empresa As New General(1, 21)
-        empresa.Update_CheckBanco(True)
-        empresa.Update_CheckDomicilio(True, 1)
-        empresa.Update_CheckContacto(True, 1)
-        empresa.Update_CheckLogo(True)
-        Assert.Equal("21", Predeterminados("EmpBanco"))
-        Assert.Equal("13,21", Predeterminados("EmpDireccion"))
-        Assert.Equal("13,21", Predeterminados("EmpContacto"))
-        Assert.Equal("21", Predeterminados("EmpLogo"))
+        Assert.Equal({"21", "13,21", "13,21", "21"}, MarcarTodas(New General(1, 21), True))
     End Sub
 
     <Fact>
     Public Sub Update_Check_SinPredeterminadaPreviaLaPone()
         Ejecutar("UPDATE EmpBanco SET Predeterminado=0; UPDATE EmpDireccion SET Predeterminado=0;
             UPDATE EmpContacto SET Predeterminado=0; UPDATE EmpLogo SET Predeterminado=0;")
-        Dim empresa As New General(1, 12)
-        empresa.Update_CheckBanco(True)
-        empresa.Update_CheckDomicilio(True, 1)
-        empresa.Update_CheckContacto(True, 1)
-        empresa.Update_CheckLogo(True)
-        Assert.Equal("12", Predeterminados("EmpBanco"))
-        Assert.Equal("12", Predeterminados("EmpDireccion"))
-        Assert.Equal("12", Predeterminados("EmpContacto"))
-        Assert.Equal("12", Predeterminados("EmpLogo"))
+        Assert.Equal({"12", "12", "12", "12"}, MarcarTodas(New General(1, 12), True))
     End Sub
 
     ''' <summary>
